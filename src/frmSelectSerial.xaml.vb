@@ -1,0 +1,95 @@
+Imports System.ComponentModel
+Imports System.Windows
+Imports System.Windows.Input
+''' <summary>
+''' Lists serial ports and local network devices; the selected item's Tag decides how frmDeviceItem
+''' connects.
+''' </summary>
+Public Class frmSelectSerial
+    Dim mythd As System.Threading.Thread
+    ''' <summary>
+    ''' ListBox shows ToString of each item, so _mystr is the visible text while Tag carries the
+    ''' connection string.
+    ''' </summary>
+    Public Class listitem
+        Dim _mystr As String = ""
+        Public Tag As Object
+
+        Public Sub New(ByVal str As String, ByVal _tag As Object)
+            Me.Tag = _tag
+            _mystr = str
+        End Sub
+        Public Overrides Function ToString() As String
+
+            Return _mystr
+        End Function
+    End Class
+    Public Sub RefreshLocalDevices()
+        ' Dispatcher.Invoke marshals the update to the UI thread, since this also runs from the
+        ' OnLocalDevicesRefreshed handler.
+        Application.Current.Dispatcher.Invoke((Sub()
+                                                   If genel.ListLocalDevices.Count > 0 Then
+                                                       For Each dev As String In genel.ListLocalDevices
+
+                                                           Me.lbserials.Items.Add(New listitem("HOST : " & dev & vbCrLf & "Port : 8080" & vbCrLf & "TCP Socket, Http Port", dev))
+
+
+                                                       Next
+
+                                                   End If
+                                               End Sub))
+    End Sub
+    Private Sub Window_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
+        AddHandler genel.OnLocalDevicesRefreshed, AddressOf Me.RefreshLocalDevices
+        Me.RefreshLocalDevices()
+        If System.IO.Ports.SerialPort.GetPortNames.Length > 0 Then
+            For Each s As String In System.IO.Ports.SerialPort.GetPortNames
+                ' Each port is listed twice, once per baud rate; the Tag takes the form
+                ' "port:baud", so it never starts with "http".
+                Me.lbserials.Items.Add(New listitem("Port Adı : " & s & vbCrLf & "Port Baud : 115200" & vbCrLf & "Port Info : 8bit, Stop bit Enable, Parity : none", s & ":115200"))
+
+                Me.lbserials.Items.Add(New listitem("Port Adı : " & s & vbCrLf & "Port Baud : 74880" & vbCrLf & "Port Info : 8bit, Stop bit Enable, Parity : none", s & ":74880"))
+
+            Next
+
+        End If
+
+    End Sub
+
+    Private Sub vLinkButton_MouseLeftButtonUp(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
+
+
+        ' SelectedIndex is -1 when nothing is selected.
+        If Not Me.lbserials.SelectedIndex = -1 Then
+            Dim deviceinfo As String = Me.lbserials.SelectedItem.Tag
+            Dim f As New frmDeviceItem()
+            ' Only tags starting with "http" take the network path; everything else is treated as
+            ' a serial "port:baud" tag.
+            If deviceinfo.IndexOf("http") = 0 Then
+                f.IsConectType = frmDeviceItem.ConnectType.UseLocalNetwork
+                f.Host = deviceinfo
+            Else
+                f.IsConectType = frmDeviceItem.ConnectType.UseSerial
+                f.Host = deviceinfo
+            End If
+
+            ' Modal; this list stays blocked until the device window closes.
+            f.ShowDialog()
+
+        End If
+    End Sub
+
+    Private Sub lbserials_MouseDoubleClick(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles lbserials.MouseDoubleClick
+        ' The arguments are unused, so double-click reuses the same handler.
+        Me.vLinkButton_MouseLeftButtonUp(Nothing, Nothing)
+
+    End Sub
+
+    Private Sub frmSelectSerial_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+        Try
+            mythd.Abort()
+        Catch ex As Exception
+
+        End Try
+    End Sub
+End Class

@@ -1,0 +1,6 @@
+''' <summary>
+''' Its only member is txtdata, which comes from the XAML.
+''' </summary>
+Public Class frmtabloserialdata
+
+End Class
