@@ -33,5 +33,7 @@ Public Class Application
         FrameworkElement.LanguageProperty.OverrideMetadata(GetType(FrameworkElement), _
         New FrameworkPropertyMetadata(XmlLanguage.GetLanguage( _
               CultureInfo.CurrentCulture.IetfLanguageTag)))
+        ' A window named on the command line, such as frmNumarator, starts in place of MainWindow.
+        If e.Args.Length > 0 Then StartupUri = New Uri(e.Args(0) & ".xaml", UriKind.Relative)
     End Sub
 End Class

@@ -277,9 +277,13 @@ Partial Public Class UCListExplorerViewer
             UpdateControls()
         Else
             If Me._ViewerItem = ViewerTypeEnum.Directory Then
+                Ekle(Directory.GetDirectories(Path).Select(Function(d) d & "\").ToList)
             ElseIf Me._ViewerItem = ViewerTypeEnum.File Then
+                Ekle(Directory.GetFiles(Path).ToList, True, PathTypes.File)
             ElseIf Me._ViewerItem = ViewerTypeEnum.FileAndDirectory Then
+                Ekle(Directory.GetDirectories(Path).Select(Function(d) d & "\").Concat(Directory.GetFiles(Path)).ToList, True, PathTypes.FileAndDirectory)
             End If
+            UpdateControls()
         End If
     End Sub
 
@@ -357,6 +361,7 @@ Partial Public Class UCListExplorerViewer
             End If
 
             If FilterList.Count <> 0 And ekle Then
+                ekle = False
                 For Each itmflt As String In FilterList
                     Dim y As String = tm.GetName
                     ' A filter matches any case-insensitive occurrence of its text in the name.
@@ -371,11 +376,11 @@ ekleKontrol:
                 If _ViewerItemType = ViewerItemTypeEnum.Thin Then
                     Dim tmplat As ExplorerViewerThinItem
                     If tm.Type = PathTypes.Folder Then
-                        tmplat = New ExplorerViewerThinItem(tm.Path, tm.GetName, New BitmapImage(New Uri("/Ixvemex_Hidro_Server;component/images/Folder_Open.png", UriKind.Relative)))
+                        tmplat = New ExplorerViewerThinItem(tm.Path, tm.GetName, New BitmapImage(New Uri("/BrabeZo;component/images/Folder_Open.png", UriKind.Relative)))
                     ElseIf tm.Type = PathTypes.Disc Then
-                        tmplat = New ExplorerViewerThinItem(tm.Path, tm.GetName, New BitmapImage(New Uri("/Ixvemex_Hidro_Server;component/images/Folder_Open.png", UriKind.Relative)))
+                        tmplat = New ExplorerViewerThinItem(tm.Path, tm.GetName, New BitmapImage(New Uri("/BrabeZo;component/images/Folder_Open.png", UriKind.Relative)))
                     Else
-                        tmplat = New ExplorerViewerThinItem(tm.Path, tm.GetName, New BitmapImage(New Uri("/Ixvemex_Hidro_Server;component/images/png_text_file.png", UriKind.Relative)))
+                        tmplat = New ExplorerViewerThinItem(tm.Path, tm.GetName, New BitmapImage(New Uri("/BrabeZo;component/images/png_text_file.png", UriKind.Relative)))
                     End If
                     tmplat.BackGroundColorOne = Me.ItemBackGroundColorOne
                     tmplat.BackGroundColorTwo = Me.ItemBackGroundColorTwo

@@ -136,13 +136,13 @@ Partial Public Class brarevo_device_01
                                                           End If
                                                           Deneme = 0
                                                           ' Parsing and the success event run on the UI
-                                                          ' dispatcher. The failure event in the Catch block
-                                                          ' is raised on the worker thread.
+                                                          ' dispatcher, and so does the failure event in the
+                                                          ' Catch block, whose handlers may close a window.
                                                           My.Application.Dispatcher.Invoke(Sub() AllInfoDataGeldi(data))
                                                       End If
                                                   End If
                                               Catch ex As Exception
-                                                  RaiseEvent OnInfoResponse(Nothing, New ResponseReturn With {.IsError = True})
+                                                  My.Application.Dispatcher.Invoke(Sub() RaiseEvent OnInfoResponse(Nothing, New ResponseReturn With {.IsError = True}))
                                               End Try
                                           End Sub)
             t.Start()
@@ -420,13 +420,12 @@ Partial Public Class brarevo_device_01
     End Sub
 
     ''' <summary>
-    ''' This writes one key=value line per changed field. It returns True only when the serial port
-    ''' is open and spsetupdata accepts the text.
+    ''' This writes one key=value line per changed field. It returns True only when the link is set
+    ''' (on a serial link, its port open) and spsetupdata sends every line.
     ''' </summary>
     Public Function SetupDevice(devinfo As DeviceInfo) As Boolean
-        If IsUseConnect = ConnectType.UseSerial Then
-            Dim spmes = SeriPortDevice.GetSeriPortDevice(SerialName)
-            If spmes.sp.IsOpen Then
+        If IsUseConnect = ConnectType.UseSerial Or IsUseConnect = ConnectType.UseLocalNetwork Then
+            If IsUseConnect = ConnectType.UseLocalNetwork OrElse SeriPortDevice.GetSeriPortDevice(SerialName).sp.IsOpen Then
                 Dim stringdata As String = ""
                 ' The clock is compared as formatted date and time text, so differences below one
                 ' second do not count as a change.
@@ -486,13 +485,31 @@ Partial Public Class brarevo_device_01
                 If Not spsetupdata(stringdata) Then Return False
                 Return True
             End If
-        ElseIf IsUseConnect = ConnectType.UseLocalNetwork Then
-
-
         End If
 
 
         Return False
+    End Function
+
+    ''' <summary>
+    ''' Sends the setup text one key=value line at a time over the link set by SetConfig, and
+    ''' returns False as soon as a line fails to go through.
+    ''' </summary>
+    Private Function spsetupdata(stringdata As String) As Boolean
+        Try
+            For Each line In stringdata.Split({vbNewLine}, StringSplitOptions.RemoveEmptyEntries)
+                If IsUseConnect = ConnectType.UseSerial Then
+                    SeriPortDevice.GetSeriPortDevice(SerialName).sp.WriteLine(line)
+                Else
+                    Dim request As WebRequest = WebRequest.Create(urlhost + "/?" + line)
+                    request.Timeout = 8000
+                    request.GetResponse().Close()
+                End If
+            Next
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
     End Function
 
     ''' <summary>

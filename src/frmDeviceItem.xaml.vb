@@ -176,9 +176,11 @@ Public Class frmDeviceItem
 
             Dim deviceinfo As New DeviceInfo
 
-            ' Unless ticked, the unit's date is left at the DeviceInfo default.
+            ' Unless ticked, the unit's own time is kept, so no clock line is sent.
             If cbtarihsaat.IsChecked = True Then
                 deviceinfo.Tarih = Now
+            Else
+                deviceinfo.Tarih = device.DeviceInfo.Tarih
             End If
 
             deviceinfo.Wifi = cmbwifiname.Text

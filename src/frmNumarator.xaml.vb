@@ -22,7 +22,7 @@ Partial Public Class frmNumarator
     ''' Returns at once, because all scanning runs on background threads.
     ''' </summary>
     Public Sub RefreshLocalDevices()
-        Dim worker As System.Threading.Thread = New Threading.Thread(Sub()
+        Dim worker As System.Threading.Thread = New System.Threading.Thread(Sub()
                                        Dim hostEntry As System.Net.IPHostEntry = System.Net.Dns.GetHostEntry(System.Net.Dns.GetHostName)
                                        Dim ipStr As String = ""
                                        ' If there are several IPv4 addresses, the last one wins.
@@ -43,7 +43,7 @@ Partial Public Class frmNumarator
                                            ' The address number is passed through Start, so each
                                            ' thread gets its own value instead of sharing the loop
                                            ' variable.
-                                           Dim worker_2 As New Threading.Thread(Sub(i As Integer)
+                                           Dim worker_2 As New System.Threading.Thread(Sub(i As Integer)
                                                                                     Dim httpResponse As System.Net.HttpWebResponse
                                                                                     Try
                                                                                         Dim httpRequest As System.Net.WebRequest
@@ -78,7 +78,7 @@ Partial Public Class frmNumarator
                                            worker_2.Start(ipNumber)
                                            ' Starting all threads takes about 254 × 0.1 s ≈ 25 s,
                                            ' and the last reply can arrive up to 2 s after that.
-                                           Threading.Thread.Sleep(100)
+                                           System.Threading.Thread.Sleep(100)
                                        Next
                                    End Sub)
         worker.Start()

@@ -86,9 +86,9 @@ Public Class frmTablo
                     data.OrtamNem = data.OrtamNem / 2
 
                 Else
-                    ' The first reading of each day becomes that day's entry, so its Tarih is the
-                    ' date written for the row.
-                    debug.Add(myDataList(i).Tarih.ToShortDateString, myDataList(i))
+                    ' A copy of the first reading of each day becomes that day's entry, so its Tarih
+                    ' is the date written for the row and myDataList is left as it is.
+                    debug.Add(myDataList(i).Tarih.ToShortDateString, New vDataType With {.Tarih = myDataList(i).Tarih, .BuzSicaklik = myDataList(i).BuzSicaklik, .OrtamSicaklik = myDataList(i).OrtamSicaklik, .OrtamNem = myDataList(i).OrtamNem})
                 End If
             Next
             Dim sldoc As New SLDocument

@@ -294,6 +294,14 @@ Public Class uc_device
 
     End Sub
 
+    Private Sub vlinkbtn_baslat_durdur_MouseLeftButtonUp(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles vlinkbtn_baslat_durdur.MouseLeftButtonUp
+        If TimerDurumu = TimerDurumlari.LimDurdur Then
+            yenile()
+        Else
+            baglantitimergorevi(TimerDurumlari.LimDurdur)
+        End If
+    End Sub
+
     Private Sub vlinkbtndurum_MouseLeftButtonUp(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles vlinkbtndurum.MouseLeftButtonUp
 
         ' Only devices on the local network open the detail window; other clicks do nothing.
