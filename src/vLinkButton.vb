@@ -88,8 +88,8 @@ Public Class vLinkButton
     End Sub
     Friend Sub buttonlarıyenile()
 
-        ' The parent must be a Grid.
-        For Each cn As UIElement In CType(Me.Parent, Grid).Children
+        ' The parent must be a panel, such as a Grid or a StackPanel.
+        For Each cn As UIElement In CType(Me.Parent, Panel).Children
             If TypeOf cn Is vLinkButton Then
                 Dim lnkbt As vLinkButton = cn
                 If Not lnkbt Is Me Then
