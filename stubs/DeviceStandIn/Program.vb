@@ -3,7 +3,6 @@
 ' readings that it makes from the time of day.
 ' Start: DeviceStandIn.exe [prefix] [name], by default http://+:8080/ and "Cihaz".
 Imports System.Globalization
-Imports System.IO
 Imports System.Net
 Imports System.Text
 

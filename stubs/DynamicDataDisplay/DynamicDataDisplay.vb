@@ -1,7 +1,5 @@
 ' Stand-in for the DynamicDataDisplay chart library, which no package registry serves. It holds
 ' only what BrabeZo uses and keeps what it is handed; it draws nothing.
-Imports System.Collections.Generic
-Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Markup
 Imports System.Windows.Media
