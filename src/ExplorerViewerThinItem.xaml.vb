@@ -19,7 +19,7 @@ Public Class ExplorerViewerThinItem
             efect.ShadowDepth = 0
             efect.Direction = 0
             efect.Color = ForeGroundColorOne
-            efect.Opacity = 50
+            efect.Opacity = 0.5
 
 
             Label1.Effect = efect

@@ -45,11 +45,14 @@ Class MainWindow
 
     Public Sub RefreshDevices()
         gridlst.Children.Clear()
+        ' The lock keeps the scanner threads from adding devices meanwhile.
+        SyncLock genel.ListLocalDevices
         For Each ipone As String In genel.ListLocalDevices
             Dim item As New uc_device
             item.SetConfig(brarevo_device_01.ConnectType.UseLocalNetwork, ipone)
             gridlst.Children.Add(item)
         Next
+        End SyncLock
     End Sub
 
     Private Sub vLinkButton8_MouseLeftButtonUp(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles vLinkButton8.MouseLeftButtonUp

@@ -60,7 +60,8 @@ Public Class SeriPortDevice
         End Function
 
         ''' <summary>
-        ''' Returns at once. The reply arrives later through _delegate on the dispatcher thread.
+        ''' Returns at once, True when the port is open to send on. The reply arrives later through
+        ''' _delegate on the dispatcher thread.
         ''' </summary>
         Public Function WriteLine(ByVal _data As String, ByVal _delegate As EventHandler(Of SerialResponseEventArgs)) As Boolean
             Dim t As New Thread(Sub()
@@ -73,7 +74,12 @@ Public Class SeriPortDevice
                                             Dim are As New AutoResetEvent(False)
 
                                             Dim SerialData As String
-                                            sp.WriteLine(_data)
+                                            ' A write that fails, as on an unplugged device, sends
+                                            ' nothing, so the reads below end the reply as "error:".
+                                            Try
+                                                sp.WriteLine(_data)
+                                            Catch ex As Exception
+                                            End Try
                                             ' Waits 100 ms so the device can start answering
                                             ' before reading begins.
                                             Thread.Sleep(100)
@@ -102,11 +108,14 @@ Public Class SeriPortDevice
                                             End While
 
                                             ' The worker blocks on are until the handler has run
-                                            ' on the UI thread. The next command waits for the
-                                            ' handler to finish.
+                                            ' on the UI thread, even if it throws. The next command
+                                            ' waits for the handler to finish.
                                             My.Application.Dispatcher.BeginInvoke(Sub()
-                                                                                      _delegate.Invoke(_data, New SerialResponseEventArgs(SerialData))
-                                                                                      are.Set()
+                                                                                      Try
+                                                                                          _delegate.Invoke(_data, New SerialResponseEventArgs(SerialData))
+                                                                                      Finally
+                                                                                          are.Set()
+                                                                                      End Try
 
                                                                                   End Sub)
                                             are.WaitOne()
@@ -117,7 +126,7 @@ Public Class SeriPortDevice
                                     Return
                                 End Sub)
             t.Start()
-
+            Return sp.IsOpen
 
         End Function
         ''' <summary>

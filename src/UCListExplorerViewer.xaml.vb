@@ -331,10 +331,11 @@ Partial Public Class UCListExplorerViewer
             End If
             ' In Normal mode the controls are rebuilt only when the count per row or column
             ' changes. For example, a width of 500 gives 500 \ 85 = 5. An unchanged count exits
-            ' here, and Reviewed is not raised.
+            ' here, and Reviewed is not raised, but Review is free to run again.
             If diziw <> ensondizilim Then
                 ensondizilim = diziw
             Else
+                islembitti = True
                 Exit Sub
             End If
         End If
@@ -344,6 +345,8 @@ Partial Public Class UCListExplorerViewer
             Try
                 art = 0
                 Me.LayoutRoot.Children.Clear()
+                ' The selected controls go with the old list, whose indexes their tags hold.
+                _selecteditems = New List(Of Object)
                 updateisactive = False
             Catch ex As Exception
 
@@ -584,9 +587,9 @@ ekleKontrol:
                 lstofseleectitems = New List(Of Object)
                 For Each tr As Object In LayoutRoot.Children
                     Try
-                        ' Children that are not Controls, such as the selection Border, fail this
-                        ' conversion and are skipped by the Catch.
-                        Dim tmpbtn As Control = tr
+                        ' Children that are not items, such as the selection Border and the empty
+                        ' listing's label, fail this conversion and are skipped by the Catch.
+                        Dim tmpbtn As ExplorerViewerThinItem = tr
                         ' Items and the box are compared by their margins, because rows are
                         ' positioned by top margin. Touching edges count as overlap.
                         If tmpbtn.Margin.Top + tmpbtn.ActualHeight >= rctmin_y And tmpbtn.Margin.Top <= rctmin_y + rctmax_y And tmpbtn.Margin.Left + tmpbtn.ActualWidth >= rctmin_x And tmpbtn.Margin.Left <= rctmin_x + rctmax_x Then

@@ -73,8 +73,8 @@ Partial Public Class brarevo_device_01
         DeviceInfo.NemAlarm.AlarmMax = GetStringsTwoReferance(datastr, "<namax>", "</namax>")(0)
         DeviceInfo.NemAlarm.AlarmMin = GetStringsTwoReferance(datastr, "<namin>", "</namin>")(0)
 
-        ' Status is appended to, not reset, so every reply adds another block.
-        DeviceInfo.Status &= "STATUS" & vbNewLine & " Server : " & GetStringsTwoReferance(datastr, "<UserServer>", "</UserServer>")(0) & vbNewLine
+        ' Status is started anew, so it holds only this reply's block.
+        DeviceInfo.Status = "STATUS" & vbNewLine & " Server : " & GetStringsTwoReferance(datastr, "<UserServer>", "</UserServer>")(0) & vbNewLine
         ' Only the number before the first space is kept. For humidity, the percent sign is also
         ' removed.
         DeviceInfo.BuzdolabiSicaklik = GetStringsTwoReferance(datastr, "<Buzdolabi_Sicaklik>", "</Buzdolabi_Sicaklik>")(0).Split(" ")(0)
@@ -120,6 +120,7 @@ Partial Public Class brarevo_device_01
                                                       Dim reader As StreamReader = _
                 New StreamReader(request.GetResponse().GetResponseStream())
                                                       Dim data = reader.ReadToEnd()
+                                                      reader.Close()
                                                       If Not String.IsNullOrEmpty(data) Then
                                                           ' A reply must contain both the opening and closing
                                                           ' allinfo tags. Otherwise the request is retried,
@@ -303,7 +304,7 @@ Partial Public Class brarevo_device_01
 
                                                                            End Try
                                                                        Next
-                                                                       RaiseEvent OnDataResponse(Nothing, New ResponseListReturn(Of vDataType) With {.IsError = True, .ListData = oncekidata})
+                                                                       RaiseEvent OnDataResponse(Nothing, New ResponseListReturn(Of vDataType) With {.ListData = oncekidata})
 
                                                                    Else
                                                                        RaiseEvent OnDataResponse(Nothing, New ResponseListReturn(Of vDataType) With {.IsError = True, .ListData = oncekidata})
@@ -345,7 +346,18 @@ Partial Public Class brarevo_device_01
                                                     ' This waits at most 20 seconds per month's reply.
                                                     request.Timeout = 20000
                                                     Dim mstr As New MemoryStream
-                                                    request.GetResponse().GetResponseStream().CopyTo(mstr)
+                                                    ' A device that does not answer in time ends the
+                                                    ' read with an error reply.
+                                                    Try
+                                                        Using cevap = request.GetResponse()
+                                                            cevap.GetResponseStream().CopyTo(mstr)
+                                                        End Using
+                                                    Catch ex As Exception
+                                                        My.Application.Dispatcher.Invoke(Sub()
+                                                                                             RaiseEvent OnDataResponse(Nothing, New ResponseListReturn(Of vDataType) With {.IsError = True, .ListData = oncekidata})
+                                                                                         End Sub)
+                                                        Exit Sub
+                                                    End Try
                                                     Dim arrays = mstr.ToArray
                                                     Dim data As String = ConvertBytetoString(arrays)
                                                     If Not String.IsNullOrEmpty(data) Then
@@ -396,15 +408,18 @@ Partial Public Class brarevo_device_01
                                                                                                          End Sub)
                                                                     End If
                                                                 Catch ex As Exception
-                                                                    Dim tarihstr As String = taris(i)
-                                                                    Dim hataTarih = New Date(CInt(tarihstr.Split(".")(0)) + 2000, CInt(tarihstr.Split(".")(1)), CInt(tarihstr.Split(".")(2)), 0, 0, 0)
-                                                                    If bitdate.ToShortDateString = hataTarih.ToShortDateString Then
-                                                                        My.Application.Dispatcher.Invoke(Sub()
-                                                                                                             RaiseEvent OnDataResponse(Nothing, New ResponseListReturn(Of vDataType) With {.ListData = oncekidata})
-                                                                                                         End Sub)
-                                                                        Exit Sub
+                                                                    Try
+                                                                        Dim tarihstr As String = taris(i)
+                                                                        Dim hataTarih = New Date(CInt(tarihstr.Split(".")(0)) + 2000, CInt(tarihstr.Split(".")(1)), CInt(tarihstr.Split(".")(2)), 0, 0, 0)
+                                                                        If bitdate.ToShortDateString = hataTarih.ToShortDateString Then
+                                                                            My.Application.Dispatcher.Invoke(Sub()
+                                                                                                                 RaiseEvent OnDataResponse(Nothing, New ResponseListReturn(Of vDataType) With {.ListData = oncekidata})
+                                                                                                             End Sub)
+                                                                            Exit Sub
 
-                                                                    End If
+                                                                        End If
+                                                                    Catch ex2 As Exception
+                                                                    End Try
 
                                                                 End Try
                                                             Next

@@ -85,8 +85,8 @@ Class frmCihazlar
             Exit Do
         Loop
 
-        ' ekle picks a colour by list-box position, so that position must be below the number of
-        ' colours added here.
+        ' ekle picks a colour by list-box position, and positions past the last colour start over
+        ' from the first.
         clr.Add(Color.FromArgb(255, 55, 125, 255))
         clr.Add(Color.FromArgb(255, 153, 255, 51))
         clr.Add(Color.FromArgb(255, 255, 150, 125))
@@ -122,11 +122,13 @@ Class frmCihazlar
         Dim gecici As String = p.StandardOutput.ReadToEnd
 
         p.WaitForExit()
+        p.Dispose()
 
         Dim varlist As New List(Of String)
-        ' Splitting on "S" turns each "SSID n : name" line into a chunk starting with "ID". The
-        ' name runs from after the colon to the line break, and Trim drops the carriage return.
-        Dim agiplist() As String = gecici.Split("S")
+        ' Splitting on a line break followed by "SS" turns each "SSID n : name" line into a chunk
+        ' starting with "ID". The name runs from after the colon to the line break, and Trim drops
+        ' the carriage return.
+        Dim agiplist() As String = gecici.Split({vbCrLf & "SS"}, StringSplitOptions.None)
 
         For Each agi As String In agiplist
             If agi.IndexOf("ID") = 0 Then
@@ -190,6 +192,11 @@ Class frmCihazlar
                                                   gelensayi = 0
                                               End Try
 
+                                              ' The dictionary and the list are read and changed on
+                                              ' the UI thread only, where the chart and the table
+                                              ' read them, and Invoke blocks this reader thread until
+                                              ' that runs.
+                                              plotter.Dispatcher.Invoke(Sub()
                                               Dim gds As SPortGrafik = Nothing
                                               ' The entry is added only after the thread starts,
                                               ' so lines read before registration are dropped.
@@ -209,14 +216,11 @@ Class frmCihazlar
                                                   gds.mylistdata.Add(New vDataType With {.Tarih = Now, .OrtamSicaklik = gelensayi})
 
                                                   ' The chart's data source wraps this same mylistdata
-                                                  ' list. Re-setting the mapping on the UI thread
-                                                  ' makes the chart redraw, and Invoke blocks this
-                                                  ' reader thread until that runs.
-                                                  plotter.Dispatcher.Invoke(Sub()
-                                                                                gds.lstdata.SetXYMapping(New Func(Of vDataType, Double)(Function(p) dateAxis.ConvertToDouble(p.Tarih)), New Func(Of vDataType, Double)(Function(v) v.OrtamSicaklik))
-                                                                            End Sub, DispatcherPriority.Background)
+                                                  ' list. Re-setting the mapping makes the chart redraw.
+                                                  gds.lstdata.SetXYMapping(New Func(Of vDataType, Double)(Function(p) dateAxis.ConvertToDouble(p.Tarih)), New Func(Of vDataType, Double)(Function(v) v.OrtamSicaklik))
 
                                               End If
+                                              End Sub, DispatcherPriority.Background)
                                           Catch ex As Exception
                                               Exit Do
                                           End Try
@@ -232,7 +236,7 @@ Class frmCihazlar
         Dim ds As EnumerableDataSource(Of vDataType) = New EnumerableDataSource(Of vDataType)(t1)
 
 
-        plotter.AddLineGraph(ds, clr(index), 1, sp.PortName)
+        plotter.AddLineGraph(ds, clr(index Mod clr.Count), 1, sp.PortName)
 
         vaxis.Content = sp.PortName
 
@@ -287,7 +291,13 @@ Class frmCihazlar
                 ' is the port and the text after it is the baud rate.
                 Dim serial As String() = CStr(lstboxserial.SelectedValue).Split("_")
 
-                ekle(i, serial(0), serial(1))
+                ' A port that is busy, missing or listed twice is reported and skipped, so the
+                ' ports opened before it stay tracked and Durdur closes them.
+                Try
+                    ekle(i, serial(0), serial(1))
+                Catch ex As Exception
+                    MsgBox("Port açılamadı : " & serial(0))
+                End Try
 
             Next
 
@@ -318,5 +328,12 @@ Class frmCihazlar
 
         frm.Show()
 
+    End Sub
+
+    ''' <summary>
+    ''' Closing the window stops the running ports as Durdur does, which ends their reader threads.
+    ''' </summary>
+    Private Sub frmCihazlar_Closed(sender As Object, e As EventArgs) Handles Me.Closed
+        If btnBaslat.Content = "Durdur" Then btnBaslat_Click(Nothing, Nothing)
     End Sub
 End Class

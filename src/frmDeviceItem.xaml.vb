@@ -56,7 +56,7 @@ Public Class frmDeviceItem
 
         ' Removes one LineGraph, then restarts, because removing shifts the indexes of later
         ' children; it stops once no LineGraph is left.
-        For i = 0 To plotter.Children.Count - 1
+        For i As Integer = 0 To plotter.Children.Count - 1
             If TypeOf (plotter.Children.Item(i)) Is LineGraph Then
                 plotter.Children.RemoveAt(i)
                 GrafikUpdate()
@@ -133,11 +133,12 @@ Public Class frmDeviceItem
         ' this waits.
         Dim wifi As String = wifiProc.StandardOutput.ReadToEnd()
         wifiProc.WaitForExit()
+        wifiProc.Dispose()
 
 
-        ' Splitting "SSID" on "S" leaves chunks starting with "ID", which hold one network name
-        ' each.
-        Dim Infos() As String = wifi.Split("S")
+        ' Splitting on a line break followed by "SS" leaves chunks starting with "ID", which hold
+        ' one network name each, whatever letters the name holds.
+        Dim Infos() As String = wifi.Split({vbNewLine & "SS"}, StringSplitOptions.None)
 
         For Each item As String In Infos
             If item.IndexOf("ID") = 0 Then
@@ -171,7 +172,7 @@ Public Class frmDeviceItem
 
     Private Sub vLinkButton_MouseLeftButtonUp_2(sender As Object, e As MouseButtonEventArgs)
         ' Repeats until SetupDevice succeeds or the failure count passes 2; the count is reset
-        ' only on success.
+        ' when either happens, so every press gets three attempts.
         While True
 
             Dim deviceinfo As New DeviceInfo
@@ -209,6 +210,7 @@ Public Class frmDeviceItem
                 kurmadeneme = kurmadeneme + 1
 
                 If kurmadeneme > 2 Then
+                    kurmadeneme = 0
                     MsgBox("Hata, Kurulamadı. Lütfen Tekrar Deneyiniz.")
                     Exit While
                 End If

@@ -52,9 +52,12 @@ Partial Public Class frmNumarator
                                                                                         httpResponse = DirectCast(httpRequest.GetResponse(), System.Net.HttpWebResponse)
                                                                                         Dim sr As System.IO.StreamReader = New System.IO.StreamReader(httpRequest.GetResponse.GetResponseStream)
                                                                                         Dim sonuc As String = sr.ReadToEnd
+                                                                                        sr.Close()
                                                                                         If Not String.IsNullOrEmpty(sonuc) Then
                                                                                             ' Devices are matched by URL, so a repeated scan
-                                                                                            ' does not add the same device twice.
+                                                                                            ' does not add the same device twice. The lock
+                                                                                            ' keeps other scan threads and the UI out meanwhile.
+                                                                                            SyncLock ListLocalDevices
                                                                                             For Each device As Cihaz In ListLocalDevices
                                                                                                 If device.ip = (ipStr + i.ToString + ":80") Then
                                                                                                     Exit Sub
@@ -64,6 +67,7 @@ Partial Public Class frmNumarator
                                                                                             newDevice.adi = sonuc
                                                                                             newDevice.ip = ipStr + i.ToString + ":80"
                                                                                             ListLocalDevices.Add(newDevice)
+                                                                                            End SyncLock
                                                                                             ' Raised once for each newly found device.
                                                                                             RaiseEvent OnLocalDevicesRefreshed()
                                                                                         End If
@@ -94,6 +98,7 @@ Partial Public Class frmNumarator
                                                 ' in the shown code turns a label back from green,
                                                 ' so green means the display was seen at least once.
                                                 My.Application.Dispatcher.Invoke(Sub()
+                                                                                     SyncLock ListLocalDevices
                                                                                      For Each device As Cihaz In ListLocalDevices
 
 
@@ -106,6 +111,7 @@ Partial Public Class frmNumarator
                                                                                          End If
 
                                                                                      Next
+                                                                                     End SyncLock
                                                                                  End Sub)
                                             End Sub
         ' The rescan interval is 2 minutes 30 seconds.
@@ -155,7 +161,9 @@ Partial Public Class frmNumarator
             Exit Sub
         End Try
 
-        ' Each device has its own Try, so one unreachable display does not stop the others.
+        ' Each device has its own Try, so one unreachable display does not stop the others. The
+        ' lock keeps the scan threads from adding devices meanwhile.
+        SyncLock ListLocalDevices
         For Each device As Cihaz In ListLocalDevices
             Try
 
@@ -167,6 +175,7 @@ Partial Public Class frmNumarator
                     httpResponse = DirectCast(httpRequest.GetResponse(), System.Net.HttpWebResponse)
                     Dim sr As System.IO.StreamReader = New System.IO.StreamReader(httpRequest.GetResponse.GetResponseStream)
                     Dim sonuc As String = sr.ReadToEnd
+                    sr.Close()
 
                     ' The box is cleared only after a reply, so a failed send leaves the number in
                     ' place.
@@ -177,6 +186,7 @@ Partial Public Class frmNumarator
             End Try
 
         Next
+        End SyncLock
     End Sub
 
     ''' <summary>
@@ -198,6 +208,7 @@ Partial Public Class frmNumarator
             Exit Sub
         End Try
 
+        SyncLock ListLocalDevices
         For Each device As Cihaz In ListLocalDevices
             Try
 
@@ -209,6 +220,7 @@ Partial Public Class frmNumarator
                     httpResponse = DirectCast(httpRequest.GetResponse(), System.Net.HttpWebResponse)
                     Dim sr As System.IO.StreamReader = New System.IO.StreamReader(httpRequest.GetResponse.GetResponseStream)
                     Dim sonuc As String = sr.ReadToEnd
+                    sr.Close()
                     txtnum2.Text = ""
                 End If
             Catch ex As Exception
@@ -217,6 +229,7 @@ Partial Public Class frmNumarator
 
 
         Next
+        End SyncLock
     End Sub
 
     Private Sub txtnum2_KeyUp(sender As Object, e As KeyEventArgs) Handles txtnum2.KeyUp

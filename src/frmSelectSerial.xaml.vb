@@ -26,17 +26,19 @@ Public Class frmSelectSerial
     End Class
     Public Sub RefreshLocalDevices()
         ' Dispatcher.Invoke marshals the update to the UI thread, since this also runs from the
-        ' OnLocalDevicesRefreshed handler.
+        ' OnLocalDevicesRefreshed handler. A device already listed is not added again.
         Application.Current.Dispatcher.Invoke((Sub()
+                                                   SyncLock genel.ListLocalDevices
                                                    If genel.ListLocalDevices.Count > 0 Then
                                                        For Each dev As String In genel.ListLocalDevices
 
-                                                           Me.lbserials.Items.Add(New listitem("HOST : " & dev & vbCrLf & "Port : 8080" & vbCrLf & "TCP Socket, Http Port", dev))
+                                                           If Not Me.lbserials.Items.OfType(Of listitem).Any(Function(x) dev.Equals(x.Tag)) Then Me.lbserials.Items.Add(New listitem("HOST : " & dev & vbCrLf & "Port : 8080" & vbCrLf & "TCP Socket, Http Port", dev))
 
 
                                                        Next
 
                                                    End If
+                                                   End SyncLock
                                                End Sub))
     End Sub
     Private Sub Window_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
@@ -86,6 +88,7 @@ Public Class frmSelectSerial
     End Sub
 
     Private Sub frmSelectSerial_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+        RemoveHandler genel.OnLocalDevicesRefreshed, AddressOf Me.RefreshLocalDevices
         Try
             mythd.Abort()
         Catch ex As Exception

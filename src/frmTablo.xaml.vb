@@ -73,6 +73,8 @@ Public Class frmTablo
             ' Keyed by the short date string, so all readings from the same calendar day fall into
             ' one entry; the key format follows the current culture.
             Dim debug As New Dictionary(Of String, vDataType)
+            ' The number of readings of each day, which its sums are divided by when written.
+            Dim adet As New Dictionary(Of String, Integer)
 
             For i As Integer = 0 To myDataList.Count - 1
                 Dim data As New vDataType
@@ -80,15 +82,13 @@ Public Class frmTablo
                     data.BuzSicaklik += myDataList(i).BuzSicaklik
                     data.OrtamSicaklik += myDataList(i).OrtamSicaklik
                     data.OrtamNem += myDataList(i).OrtamNem
-
-                    data.BuzSicaklik = data.BuzSicaklik / 2
-                    data.OrtamSicaklik = data.OrtamSicaklik / 2
-                    data.OrtamNem = data.OrtamNem / 2
+                    adet(myDataList(i).Tarih.ToShortDateString) += 1
 
                 Else
                     ' A copy of the first reading of each day becomes that day's entry, so its Tarih
                     ' is the date written for the row and myDataList is left as it is.
                     debug.Add(myDataList(i).Tarih.ToShortDateString, New vDataType With {.Tarih = myDataList(i).Tarih, .BuzSicaklik = myDataList(i).BuzSicaklik, .OrtamSicaklik = myDataList(i).OrtamSicaklik, .OrtamNem = myDataList(i).OrtamNem})
+                    adet.Add(myDataList(i).Tarih.ToShortDateString, 1)
                 End If
             Next
             Dim sldoc As New SLDocument
@@ -102,9 +102,9 @@ Public Class frmTablo
                 cnt += 1
                 ' Only the date is written here, since each row stands for a whole day.
                 sldoc.SetCellValue(cnt, 1, debug.Values(i).Tarih.ToShortDateString)
-                sldoc.SetCellValue(cnt, 2, debug.Values(i).BuzSicaklik)
-                sldoc.SetCellValue(cnt, 3, debug.Values(i).OrtamSicaklik)
-                sldoc.SetCellValue(cnt, 4, debug.Values(i).OrtamNem)
+                sldoc.SetCellValue(cnt, 2, debug.Values(i).BuzSicaklik / adet(debug.Keys(i)))
+                sldoc.SetCellValue(cnt, 3, debug.Values(i).OrtamSicaklik / adet(debug.Keys(i)))
+                sldoc.SetCellValue(cnt, 4, debug.Values(i).OrtamNem / adet(debug.Keys(i)))
             Next
             sldoc.SaveAs(_svdlg.FileName)
             System.Diagnostics.Process.Start(_svdlg.FileName)

@@ -78,15 +78,19 @@ Public Class genel
                                                                                                                Dim cevap As HttpWebResponse = DirectCast(istek.GetResponse, HttpWebResponse)
                                                                                                                Dim okuyucu As New StreamReader(istek.GetResponse.GetResponseStream)
                                                                                                                Dim veri As String = okuyucu.ReadToEnd
+                                                                                                               okuyucu.Close()
                                                                                                                If Not String.IsNullOrEmpty(veri) Then
                                                                                                                    ' Entries persist across refreshes, and this check
-                                                                                                                   ' keeps an address from being added twice.
+                                                                                                                   ' keeps an address from being added twice. The lock
+                                                                                                                   ' keeps other scanner threads and the UI out meanwhile.
+                                                                                                                   SyncLock ListLocalDevices
                                                                                                                    For Each cihaz As String In ListLocalDevices
                                                                                                                        If cihaz = ipadres & i.ToString & ":8080" Then
                                                                                                                            Return
                                                                                                                        End If
                                                                                                                    Next
                                                                                                                    ListLocalDevices.Add(ipadres & i.ToString & ":8080")
+                                                                                                                   End SyncLock
                                                                                                                    ' Raised on a scanner thread, so handlers that touch
                                                                                                                    ' the UI must marshal to the dispatcher.
                                                                                                                    RaiseEvent OnLocalDevicesRefreshed()
@@ -355,8 +359,8 @@ XmlReTry:
         Dim sonuc As List(Of Ip_Data_Type) = New List(Of Ip_Data_Type)
         Try
             Dim dsource As String = genel.apppath & "\iplist.xml"
-            ' This can assign Nothing when parsing keeps failing, replacing the empty list.
-            sonuc = xmlreserializeet(dsource, GetType(List(Of Ip_Data_Type)))
+            ' A file that keeps failing to parse gives Nothing, and the empty list stays.
+            sonuc = If(xmlreserializeet(dsource, GetType(List(Of Ip_Data_Type))), sonuc)
         Catch ex As Exception
 
         End Try
@@ -367,25 +371,29 @@ XmlReTry:
         ' Fields are read in the order they were written, so this sequence must match istanimyaz.
         ' Note that telefon comes before telefondis here.
         FileOpen(1, ds, OpenMode.Input, OpenAccess.Read)
-        Input(1, istasyon.istn)
-        Input(1, istasyon.suadi)
-        Input(1, istasyon.ista)
-        Input(1, istasyon.bolge)
-        Input(1, istasyon.acilistarihi)
-        Input(1, istasyon.kot)
-        Input(1, istasyon.yagisalani)
-        Input(1, istasyon.kordinat)
-        Input(1, istasyon.istnot)
-        Input(1, istasyon.telefon)
-        Input(1, istasyon.telefondis)
-        Input(1, istasyon.modemhq)
-        Input(1, istasyon.havza)
-        Input(1, istasyon.sifre)
+        ' A short or malformed file still throws to the caller, but is closed first.
+        Try
+            Input(1, istasyon.istn)
+            Input(1, istasyon.suadi)
+            Input(1, istasyon.ista)
+            Input(1, istasyon.bolge)
+            Input(1, istasyon.acilistarihi)
+            Input(1, istasyon.kot)
+            Input(1, istasyon.yagisalani)
+            Input(1, istasyon.kordinat)
+            Input(1, istasyon.istnot)
+            Input(1, istasyon.telefon)
+            Input(1, istasyon.telefondis)
+            Input(1, istasyon.modemhq)
+            Input(1, istasyon.havza)
+            Input(1, istasyon.sifre)
+        Finally
+            FileClose(1)
+        End Try
         ' Height and catchment area are stored multiplied by 100, e.g. a stored 12345 becomes
         ' 123.45.
         istasyon.kot = istasyon.kot / 100
         istasyon.yagisalani = istasyon.yagisalani / 100
-        FileClose(1)
         Return istasyon
     End Function
     ''' <summary>
@@ -419,7 +427,8 @@ XmlReTry:
             istasyon.yagisalani = istasyon.yagisalani / 100
             FileClose(1)
         Catch ex As Exception
-
+            ' A file that is short or malformed is closed, so it can be written below.
+            FileClose(1)
         End Try
         ' Fourteen values are always written so readers stay aligned. The modemhq and sifre
         ' positions are written as empty strings.

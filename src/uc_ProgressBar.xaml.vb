@@ -37,16 +37,16 @@ Public Class uc_ProgressBar
     Public Sub refreshboyutlar()
         Try
             ' The fill is sized from the rendered width. For example, ActualWidth 200 with range 0
-            ' to 1 and value 0.5 gives a 100-wide fill.
+            ' to 1 and value 0.5 gives a 100-wide fill. The value counts from MinValue.
             Dim birre As Double = ActualWidth / (MaxValue - MinValue)
-            Dim rg As Double = birre * _prgvalue
+            Dim rg As Double = birre * (_prgvalue - MinValue)
             ProgressGrid.Width = rg
             ProgressGrid.Background = Foreground
         Catch ex As Exception
             ' If assigning the width computed from ActualWidth throws, the declared Width is used
             ' instead.
             Dim birreg As Double = Width / (MaxValue - MinValue)
-            Dim rg As Double = birreg * _prgvalue
+            Dim rg As Double = birreg * (_prgvalue - MinValue)
             ProgressGrid.Width = rg
             ProgressGrid.Background = Foreground
         End Try

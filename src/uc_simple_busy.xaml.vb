@@ -23,7 +23,7 @@ Public Class uc_simple_busy
         End If
         Try
             cnt = _cnt
-            cnt.Children.Add(Me)
+            If Not cnt.Children.Contains(Me) Then cnt.Children.Add(Me)
             strinf = strinfo
             dispatcherTimer.Start()
         Catch ex As Exception

@@ -50,14 +50,14 @@ Public Class vLinkButton
             If _checked <> value And Mode = LinkButtonType.CheckedButton Then
                 buttonlarıyenile()
                 _checked = value
-                _refresh()
+                If bl Then _refresh()
                 RaiseEvent CheckedChanged(Me, _checked)
             End If
-            ' In RadioButton mode, every assignment refreshes and raises CheckedChanged, even when
-            ' the value is unchanged.
+            ' In RadioButton mode, every assignment raises CheckedChanged, and refreshes once
+            ' loaded, even when the value is unchanged.
             If Mode = LinkButtonType.RadioButton Then
                 _checked = value
-                _refresh()
+                If bl Then _refresh()
                 RaiseEvent CheckedChanged(Me, _checked)
             End If
         End Set
@@ -88,7 +88,9 @@ Public Class vLinkButton
     End Sub
     Friend Sub buttonlarıyenile()
 
-        ' The parent must be a panel, such as a Grid or a StackPanel.
+        ' Only siblings in a panel, such as a Grid or a StackPanel, are swept; a button with no
+        ' panel parent yet has none.
+        If Not TypeOf Me.Parent Is Panel Then Exit Sub
         For Each cn As UIElement In CType(Me.Parent, Panel).Children
             If TypeOf cn Is vLinkButton Then
                 Dim lnkbt As vLinkButton = cn
@@ -117,12 +119,12 @@ Public Class vLinkButton
     Private efect As New System.Windows.Media.Effects.DropShadowEffect
     Private Sub vRadioLinkButton_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         ' The flag keeps the original Foreground from being captured again if Loaded fires more
-        ' than once.
+        ' than once. Until then Checked only stores its value, and this shows it.
         If bl = False Then
             Cursor = Windows.Input.Cursors.Hand
             bckground = Foreground
 
-            backgrounddegis(False)
+            _refresh()
             bl = True
         End If
     End Sub
@@ -139,7 +141,7 @@ Public Class vLinkButton
             efect.ShadowDepth = 0
             efect.Direction = 0
             efect.Color = BlurColor
-            efect.Opacity = 50
+            efect.Opacity = 0.5
             Me.Effect = efect
             Me.Foreground = MouseOnColor
         ElseIf Mode = LinkButtonType.Link Then
@@ -147,7 +149,7 @@ Public Class vLinkButton
             efect.ShadowDepth = 0
             efect.Direction = 0
             efect.Color = BlurColor
-            efect.Opacity = 50
+            efect.Opacity = 0.5
             Me.Effect = efect
             Me.Foreground = bckground
         Else

@@ -25,6 +25,12 @@ Public Class GenelTests
 
         genel.Ip_Data_Ekle_Sil(Nothing, 0)
         Assert.Equal({"127.0.0.3"}, genel.Ip_Data_Oku().Select(Function(x) x.ip))
+
+        ' A list file that cannot be parsed reads as an empty list, and the helpers go on.
+        File.WriteAllText(genel.apppath & "\iplist.xml", "<bozuk")
+        Assert.Null(genel.GetIPData("127.0.0.3"))
+        genel.Ip_Data_Ekle_Sil(New Ip_Data_Type With {.ip = "127.0.0.4", .bilgi = "E"})
+        Assert.Equal("E", genel.GetIPData("127.0.0.4").bilgi)
     End Sub
 
     <Fact>
@@ -46,6 +52,15 @@ Public Class GenelTests
         Assert.Equal({"2", "Su2", "İst2", "Bölge", "03.04.2021", "Havza"},
                      {okunan.istn, okunan.suadi, okunan.ista, okunan.bolge, okunan.acilistarihi, okunan.havza})
         Assert.Equal(12.5F, okunan.kot)
+
+        ' A file with fewer fields than a station is written over with the caller's values.
+        File.WriteAllText(ds, """1"",""Su""" & vbNewLine)
+        genel.istanimyaz(ds, New genel.istasyontanim With {.istn = "3", .suadi = "Su3", .ista = "İst3", .bolge = "B3",
+            .acilistarihi = "05.06.2022", .kot = 7, .havza = "H3"})
+        okunan = genel.istanimoku(ds)
+        Assert.Equal({"3", "Su3", "İst3", "B3", "05.06.2022", "H3"},
+                     {okunan.istn, okunan.suadi, okunan.ista, okunan.bolge, okunan.acilistarihi, okunan.havza})
+        Assert.Equal(7.0F, okunan.kot)
     End Sub
 
     <Fact>
