@@ -55,12 +55,12 @@ Class MainWindow
         End SyncLock
     End Sub
 
-    Private Sub vLinkButton8_MouseLeftButtonUp(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles vLinkButton8.MouseLeftButtonUp
+    Private Sub vbtnhakkinda_MouseLeftButtonUp(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles vbtnhakkinda.MouseLeftButtonUp
         Dim frm As New frmAbout
         frm.ShowDialog()
     End Sub
 
-    Private Sub VLinkButton1_MouseLeftButtonUp(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles VLinkButton1.MouseLeftButtonUp
+    Private Sub vbtncihazlar_MouseLeftButtonUp(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles vbtncihazlar.MouseLeftButtonUp
         Dim frm As New frmDevices
         frm.ShowDialog()
     End Sub

@@ -308,7 +308,7 @@ Class frmCihazlar
 
     End Sub
 
-    Private Sub btnBaslat_Copy_Click(sender As Object, e As RoutedEventArgs) Handles btnBaslat_Copy.Click
+    Private Sub btnTablo_Click(sender As Object, e As RoutedEventArgs) Handles btnTablo.Click
 
         Dim frm As New frmtabloserialdata
 

@@ -133,8 +133,8 @@ Public Class uc_device
 
         Dim maxsaniye As Integer = 0
         maxsaniye = 120
-        Uc_ProgressBar1.MaxValue = maxsaniye
-        Uc_ProgressBar1.ProgressValue = limyenilemetime
+        pbyenileme.MaxValue = maxsaniye
+        pbyenileme.ProgressValue = limyenilemetime
 
         If limyenilemetime > maxsaniye - 1 Then
             ' yenile switches to retry mode, which stops this timer until the next good reply.
@@ -229,7 +229,7 @@ Public Class uc_device
 
             limyenilemetime = 0
             dispatcherYenilemeTimer.Stop()
-            Uc_ProgressBar1.ProgressValue = 0
+            pbyenileme.ProgressValue = 0
 
         ElseIf i1 = TimerDurumlari.LimDurdur Then
 
@@ -244,7 +244,7 @@ Public Class uc_device
             limyenilemetime = 0
             dispatcherYenilemeTimer.Stop()
 
-            Uc_ProgressBar1.ProgressValue = 0
+            pbyenileme.ProgressValue = 0
             pbislem.ProgressValue = 0
 
             dispatcherYenilemeTimer.Stop()
