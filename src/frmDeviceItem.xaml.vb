@@ -159,7 +159,7 @@ Public Class frmDeviceItem
     End Sub
 
 
-    Private Sub vLinkButton_MouseLeftButtonUp(sender As Object, e As MouseButtonEventArgs)
+    Private Sub btnsagimyap_MouseLeftButtonUp(sender As Object, e As MouseButtonEventArgs)
         Try
             device.GetDeviceData(dtimebas.SelectedDate, dtimebit.SelectedDate, cbsagimaraligi.Text.Split(" ")(0))
             ' The data response closes this overlay, whether or not it reports an error.
@@ -170,7 +170,7 @@ Public Class frmDeviceItem
 
     End Sub
 
-    Private Sub vLinkButton_MouseLeftButtonUp_2(sender As Object, e As MouseButtonEventArgs)
+    Private Sub vbtnkur_MouseLeftButtonUp(sender As Object, e As MouseButtonEventArgs)
         ' Repeats until SetupDevice succeeds or the failure count passes 2; the count is reset
         ' when either happens, so every press gets three attempts.
         While True
@@ -268,7 +268,7 @@ Public Class frmDeviceItem
                 dtimebit.SelectedDate = device.DeviceInfo.Tarih
                 ' The data request shows its own overlay on the chart grid.
                 ucbusy.CloseThis()
-                vLinkButton_MouseLeftButtonUp(Nothing, Nothing)
+                btnsagimyap_MouseLeftButtonUp(Nothing, Nothing)
             Else
                 ucbusy.CloseThis()
             End If

@@ -92,7 +92,7 @@ Partial Public Class frmNumarator
     Sub frmNumarator_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         End
     End Sub
-    Sub MainWindow_Loaded(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles Me.Loaded
+    Sub frmNumarator_Loaded(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles Me.Loaded
         AddHandler OnLocalDevicesRefreshed, Sub()
                                                 ' Invoke runs the handler on the UI thread. Nothing
                                                 ' in the shown code turns a label back from green,

@@ -58,7 +58,7 @@ Public Class frmSelectSerial
 
     End Sub
 
-    Private Sub vLinkButton_MouseLeftButtonUp(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
+    Private Sub SeciliCihaziAc(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
 
 
         ' SelectedIndex is -1 when nothing is selected.
@@ -82,8 +82,8 @@ Public Class frmSelectSerial
     End Sub
 
     Private Sub lbserials_MouseDoubleClick(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles lbserials.MouseDoubleClick
-        ' The arguments are unused, so double-click reuses the same handler.
-        Me.vLinkButton_MouseLeftButtonUp(Nothing, Nothing)
+        ' SeciliCihaziAc reads neither of its arguments.
+        Me.SeciliCihaziAc(Nothing, Nothing)
 
     End Sub
 

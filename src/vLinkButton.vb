@@ -117,7 +117,7 @@ Public Class vLinkButton
 
     Private bckground As Brush
     Private efect As New System.Windows.Media.Effects.DropShadowEffect
-    Private Sub vRadioLinkButton_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub vLinkButton_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         ' The flag keeps the original Foreground from being captured again if Loaded fires more
         ' than once. Until then Checked only stores its value, and this shows it.
         If bl = False Then
@@ -128,7 +128,7 @@ Public Class vLinkButton
             bl = True
         End If
     End Sub
-    Private Sub vRadioLinkButton_MouseEnter(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles Me.MouseEnter
+    Private Sub vLinkButton_MouseEnter(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles Me.MouseEnter
         backgrounddegis(True)
     End Sub
     ''' <summary>
@@ -157,14 +157,14 @@ Public Class vLinkButton
             Me.Foreground = bckground
         End If
     End Sub
-    Private Sub vRadioLinkButton_MouseLeave(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles Me.MouseLeave
+    Private Sub vLinkButton_MouseLeave(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles Me.MouseLeave
         If Checked Then
             backgrounddegis(True)
         Else
             backgrounddegis(False)
         End If
     End Sub
-    Private Sub vRadioLinkButton_MouseLeftButtonUp(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles Me.MouseLeftButtonUp
+    Private Sub vLinkButton_MouseLeftButtonUp(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles Me.MouseLeftButtonUp
         ' Every mode, including the link modes, clears checked CheckedButton siblings. Only the
         ' two button modes toggle.
         buttonlarıyenile()
