@@ -276,12 +276,12 @@ Public Class frmDeviceItem
 
     End Sub
 
-    Dim i As Integer = 0
+    Dim cihaztiklama As Integer = 0
 
     Private Sub Label_MouseLeftButtonUp(sender As Object, e As MouseButtonEventArgs)
         ' The check runs before the count goes up, so the fourth click and every later one unlock
         ' these fields.
-        If i > 2 Then
+        If cihaztiklama > 2 Then
             txtdeviceserial.IsEnabled = True
             txtsetupdate.IsEnabled = True
 
@@ -290,7 +290,7 @@ Public Class frmDeviceItem
                 txtsetupdate.Text = GetBasStr(Now.Day).ToString & GetBasStr(Now.Month).ToString & (Now.Year - 2000).ToString
             End If
         End If
-        i = i + 1
+        cihaztiklama = cihaztiklama + 1
     End Sub
 
 

@@ -7,8 +7,8 @@ Public Class frmDevices
     ''' Each click opens a new frmAddDevices window, and earlier ones stay open.
     ''' </summary>
     Private Sub vLinkButton_MouseLeftButtonUp(sender As Object, e As MouseButtonEventArgs)
-        Dim heh As New frmAddDevices
-        heh.Show()
+        Dim frm As New frmAddDevices
+        frm.Show()
 
 
     End Sub

@@ -194,14 +194,14 @@ Partial Public Class frmNumarator
     ''' </summary>
     Private Sub btnyaz2_Click(sender As Object, e As RoutedEventArgs) Handles btnyaz2.Click
 
-        Dim yazilabilir123 As Integer = 0
-        Dim yazilabilir124 As Integer = 0
+        Dim yazilabilir3 As Integer = 0
+        Dim yazilabilir4 As Integer = 0
         Try
-            yazilabilir123 = txtnum2.Text
-            yazilabilir124 = txtnum22.Text
+            yazilabilir3 = txtnum2.Text
+            yazilabilir4 = txtnum22.Text
 
-            oncekideger3 = yazilabilir123
-            oncekideger4 = yazilabilir124
+            oncekideger3 = yazilabilir3
+            oncekideger4 = yazilabilir4
 
         Catch ex As Exception
             MsgBox("Lütfen Rakam Giriniz.")
@@ -215,7 +215,7 @@ Partial Public Class frmNumarator
                 If device.adi = "3" Then
                     Dim httpResponse As System.Net.HttpWebResponse
                     Dim httpRequest As System.Net.WebRequest
-                    httpRequest = Net.HttpWebRequest.Create(device.ip + "/?msg=" & yazilabilir123)
+                    httpRequest = Net.HttpWebRequest.Create(device.ip + "/?msg=" & yazilabilir3)
                     httpRequest.Timeout = 2000
                     httpResponse = DirectCast(httpRequest.GetResponse(), System.Net.HttpWebResponse)
                     Dim sr As System.IO.StreamReader = New System.IO.StreamReader(httpRequest.GetResponse.GetResponseStream)

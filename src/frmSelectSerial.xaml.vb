@@ -63,16 +63,16 @@ Public Class frmSelectSerial
 
         ' SelectedIndex is -1 when nothing is selected.
         If Not Me.lbserials.SelectedIndex = -1 Then
-            Dim deviceinfo As String = Me.lbserials.SelectedItem.Tag
+            Dim baglanti As String = Me.lbserials.SelectedItem.Tag
             Dim f As New frmDeviceItem()
             ' Only tags starting with "http" take the network path; everything else is treated as
             ' a serial "port:baud" tag.
-            If deviceinfo.IndexOf("http") = 0 Then
+            If baglanti.IndexOf("http") = 0 Then
                 f.IsConectType = frmDeviceItem.ConnectType.UseLocalNetwork
-                f.Host = deviceinfo
+                f.Host = baglanti
             Else
                 f.IsConectType = frmDeviceItem.ConnectType.UseSerial
-                f.Host = deviceinfo
+                f.Host = baglanti
             End If
 
             ' Modal; this list stays blocked until the device window closes.

@@ -72,13 +72,13 @@ Public Class frmTablo
         If _svdlg.ShowDialog = True Then
             ' Keyed by the short date string, so all readings from the same calendar day fall into
             ' one entry; the key format follows the current culture.
-            Dim debug As New Dictionary(Of String, vDataType)
+            Dim gunluk As New Dictionary(Of String, vDataType)
             ' The number of readings of each day, which its sums are divided by when written.
             Dim adet As New Dictionary(Of String, Integer)
 
             For i As Integer = 0 To myDataList.Count - 1
                 Dim data As New vDataType
-                If debug.TryGetValue(myDataList(i).Tarih.ToShortDateString, data) Then
+                If gunluk.TryGetValue(myDataList(i).Tarih.ToShortDateString, data) Then
                     data.BuzSicaklik += myDataList(i).BuzSicaklik
                     data.OrtamSicaklik += myDataList(i).OrtamSicaklik
                     data.OrtamNem += myDataList(i).OrtamNem
@@ -87,7 +87,7 @@ Public Class frmTablo
                 Else
                     ' A copy of the first reading of each day becomes that day's entry, so its Tarih
                     ' is the date written for the row and myDataList is left as it is.
-                    debug.Add(myDataList(i).Tarih.ToShortDateString, New vDataType With {.Tarih = myDataList(i).Tarih, .BuzSicaklik = myDataList(i).BuzSicaklik, .OrtamSicaklik = myDataList(i).OrtamSicaklik, .OrtamNem = myDataList(i).OrtamNem})
+                    gunluk.Add(myDataList(i).Tarih.ToShortDateString, New vDataType With {.Tarih = myDataList(i).Tarih, .BuzSicaklik = myDataList(i).BuzSicaklik, .OrtamSicaklik = myDataList(i).OrtamSicaklik, .OrtamNem = myDataList(i).OrtamNem})
                     adet.Add(myDataList(i).Tarih.ToShortDateString, 1)
                 End If
             Next
@@ -98,13 +98,13 @@ Public Class frmTablo
             sldoc.SetCellValue(1, 4, "NEM(%)")
             Dim cnt As Integer = 1
 
-            For i As Integer = 0 To debug.Values.Count - 1
+            For i As Integer = 0 To gunluk.Values.Count - 1
                 cnt += 1
                 ' Only the date is written here, since each row stands for a whole day.
-                sldoc.SetCellValue(cnt, 1, debug.Values(i).Tarih.ToShortDateString)
-                sldoc.SetCellValue(cnt, 2, debug.Values(i).BuzSicaklik / adet(debug.Keys(i)))
-                sldoc.SetCellValue(cnt, 3, debug.Values(i).OrtamSicaklik / adet(debug.Keys(i)))
-                sldoc.SetCellValue(cnt, 4, debug.Values(i).OrtamNem / adet(debug.Keys(i)))
+                sldoc.SetCellValue(cnt, 1, gunluk.Values(i).Tarih.ToShortDateString)
+                sldoc.SetCellValue(cnt, 2, gunluk.Values(i).BuzSicaklik / adet(gunluk.Keys(i)))
+                sldoc.SetCellValue(cnt, 3, gunluk.Values(i).OrtamSicaklik / adet(gunluk.Keys(i)))
+                sldoc.SetCellValue(cnt, 4, gunluk.Values(i).OrtamNem / adet(gunluk.Keys(i)))
             Next
             sldoc.SaveAs(_svdlg.FileName)
             System.Diagnostics.Process.Start(_svdlg.FileName)

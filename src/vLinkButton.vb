@@ -8,7 +8,7 @@ Imports System.Windows.Media
 ''' </summary>
 Public Class vLinkButton
     Inherits Label
-    Private bl As Boolean = False
+    Private yuklendi As Boolean = False
     Public Property BlurColor As Color
         Get
             Return m_BlurColor
@@ -50,14 +50,14 @@ Public Class vLinkButton
             If _checked <> value And Mode = LinkButtonType.CheckedButton Then
                 buttonlarıyenile()
                 _checked = value
-                If bl Then _refresh()
+                If yuklendi Then _refresh()
                 RaiseEvent CheckedChanged(Me, _checked)
             End If
             ' In RadioButton mode, every assignment raises CheckedChanged, and refreshes once
             ' loaded, even when the value is unchanged.
             If Mode = LinkButtonType.RadioButton Then
                 _checked = value
-                If bl Then _refresh()
+                If yuklendi Then _refresh()
                 RaiseEvent CheckedChanged(Me, _checked)
             End If
         End Set
@@ -115,25 +115,24 @@ Public Class vLinkButton
     End Enum
 
 
-    Private bckground As Brush
+    Private ilkforeground As Brush
     Private efect As New System.Windows.Media.Effects.DropShadowEffect
     Private Sub vLinkButton_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         ' The flag keeps the original Foreground from being captured again if Loaded fires more
         ' than once. Until then Checked only stores its value, and this shows it.
-        If bl = False Then
+        If yuklendi = False Then
             Cursor = Windows.Input.Cursors.Hand
-            bckground = Foreground
+            ilkforeground = Foreground
 
             _refresh()
-            bl = True
+            yuklendi = True
         End If
     End Sub
     Private Sub vLinkButton_MouseEnter(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles Me.MouseEnter
         backgrounddegis(True)
     End Sub
     ''' <summary>
-    ''' The parameter shadows the field bl. True applies the glow and hover colour. In Link mode the
-    ''' glow stays even when off.
+    ''' True applies the glow and hover colour. In Link mode the glow stays even when off.
     ''' </summary>
     Public Sub backgrounddegis(ByVal bl As Boolean)
         If bl Then
@@ -151,10 +150,10 @@ Public Class vLinkButton
             efect.Color = BlurColor
             efect.Opacity = 0.5
             Me.Effect = efect
-            Me.Foreground = bckground
+            Me.Foreground = ilkforeground
         Else
             Me.Effect = Nothing
-            Me.Foreground = bckground
+            Me.Foreground = ilkforeground
         End If
     End Sub
     Private Sub vLinkButton_MouseLeave(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles Me.MouseLeave
