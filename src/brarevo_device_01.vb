@@ -203,23 +203,23 @@ Partial Public Class brarevo_device_01
                 ' month, so basdate must be the earlier date and both must fall in the same year.
                 For monthI = 0 To lastmonth
                     Dim monthDay As Integer = DateTime.DaysInMonth(basdate.Year, monthI + basdate.Month)
-                    Dim bashour As Integer = bitdate.Day
-                    Dim needday As Integer = basdate.Day
+                    Dim songun As Integer = bitdate.Day
+                    Dim ilkgun As Integer = basdate.Day
                     If monthI = 0 Then
-                        needday = basdate.Day
-                        bashour = monthDay
+                        ilkgun = basdate.Day
+                        songun = monthDay
                     Else
-                        needday = 1
-                        bashour = monthDay
+                        ilkgun = 1
+                        songun = monthDay
                     End If
                     If monthI = lastmonth Then
-                        bashour = bitdate.Day
+                        songun = bitdate.Day
                     End If
                     ' This builds the request from the year's last two digits, the month, the
                     ' first day, the last day, dk and "01". For day 5 of month 3 to day 10 of
                     ' month 4 in year 24 with dk 30, month 0 sends 240305313001 and month 1 sends
                     ' 240401103001.
-                    Dim datapw = basdate.Year.ToString.Substring(2) & GetBasStr(monthI + basdate.Month) & GetBasStr(needday) & GetBasStr(bashour) & GetBasStr(dk) & "01"
+                    Dim datapw = basdate.Year.ToString.Substring(2) & GetBasStr(monthI + basdate.Month) & GetBasStr(ilkgun) & GetBasStr(songun) & GetBasStr(dk) & "01"
                     ' CDbl turns the request into a number and back to text, so a leading zero in
                     ' the year would be dropped.
                     spmes.WriteLine("dataoku=" & CDbl(datapw), Sub(os, es)
@@ -243,27 +243,27 @@ Partial Public Class brarevo_device_01
                                                                                ' tag is taken as the bytes per sample. Only the
                                                                                ' first three bytes of each sample are read, so the
                                                                                ' width must be at least three.
-                                                                               Dim dataperhourcount = counts(i).Split(",").Count
+                                                                               Dim ornekbyte = counts(i).Split(",").Count
                                                                                ' The division is floating point, and assigning it
                                                                                ' to Integer rounds it to the nearest whole number
                                                                                ' of samples.
-                                                                               Dim countper As Integer = norbyte.Length / dataperhourcount
+                                                                               Dim gunlukornek As Integer = norbyte.Length / ornekbyte
 
                                                                                ' Samples are spread evenly over the 1440 minutes of
                                                                                ' the day from midnight. For example, 144 bytes with
                                                                                ' a three-entry table give 48 samples, 30 minutes
-                                                                               ' apart. This runs before the countper > 0 check, so
+                                                                               ' apart. This runs before the gunlukornek > 0 check, so
                                                                                ' with zero samples CInt of the infinite quotient
                                                                                ' throws and the Catch block handles that day.
-                                                                               Dim bas_ = CInt(1440 / countper)
-                                                                               Dim oncekibas = 0
-                                                                               If countper > 0 Then
+                                                                               Dim ornekaraligi = CInt(1440 / gunlukornek)
+                                                                               Dim orneksira = 0
+                                                                               If gunlukornek > 0 Then
                                                                                    ' This steps one whole sample at a time. Trailing
                                                                                    ' bytes that do not fill a whole sample are never
                                                                                    ' read.
-                                                                                   For adet = 0 To norbyte.Length - dataperhourcount Step dataperhourcount
+                                                                                   For adet = 0 To norbyte.Length - ornekbyte Step ornekbyte
                                                                                        Dim dtper As New vDataType
-                                                                                       dtper.Tarih = starttime.AddMinutes(oncekibas * bas_)
+                                                                                       dtper.Tarih = starttime.AddMinutes(orneksira * ornekaraligi)
                                                                                        dtper.BuzSicaklik = norbyte(adet)
                                                                                        dtper.OrtamSicaklik = norbyte(adet + 1)
                                                                                        dtper.OrtamNem = norbyte(adet + 2)
@@ -278,7 +278,7 @@ Partial Public Class brarevo_device_01
 
                                                                                        End With
                                                                                        oncekidata.Add(dtper)
-                                                                                       oncekibas += 1
+                                                                                       orneksira += 1
                                                                                    Next
                                                                                End If
                                                                                ' The list is reported as soon as the day matching
@@ -327,21 +327,21 @@ Partial Public Class brarevo_device_01
                                                 Dim lastmonth = Math.Abs(basdate.Month - bitdate.Month)
                                                 For monthI = 0 To lastmonth
                                                     Dim monthDay As Integer = DateTime.DaysInMonth(basdate.Year, monthI + basdate.Month)
-                                                    Dim bashour As Integer = bitdate.Day
-                                                    Dim needday As Integer = basdate.Day
+                                                    Dim songun As Integer = bitdate.Day
+                                                    Dim ilkgun As Integer = basdate.Day
                                                     If monthI = 0 Then
-                                                        needday = basdate.Day
-                                                        bashour = monthDay
+                                                        ilkgun = basdate.Day
+                                                        songun = monthDay
                                                     Else
-                                                        needday = 1
-                                                        bashour = monthDay
+                                                        ilkgun = 1
+                                                        songun = monthDay
                                                     End If
                                                     If monthI = lastmonth Then
-                                                        bashour = bitdate.Day
+                                                        songun = bitdate.Day
                                                     End If
                                                     ' The last four digits are fixed here, so dk has no
                                                     ' effect over the network.
-                                                    Dim datapw = basdate.Year.ToString.Substring(2) & GetBasStr(monthI + basdate.Month) & GetBasStr(needday) & GetBasStr(bashour) & "3003"
+                                                    Dim datapw = basdate.Year.ToString.Substring(2) & GetBasStr(monthI + basdate.Month) & GetBasStr(ilkgun) & GetBasStr(songun) & "3003"
                                                     Dim request As WebRequest = WebRequest.Create(urlhost + "/?dataoku=" & datapw)
                                                     ' This waits at most 20 seconds per month's reply.
                                                     request.Timeout = 20000
@@ -375,15 +375,15 @@ Partial Public Class brarevo_device_01
 
                                                                     If norbyte.Length < 1 Then Continue For
 
-                                                                    Dim dataperhourcount = counts(i).Split(",").Count
-                                                                    Dim countper As Integer = norbyte.Length / dataperhourcount
+                                                                    Dim ornekbyte = counts(i).Split(",").Count
+                                                                    Dim gunlukornek As Integer = norbyte.Length / ornekbyte
 
-                                                                    Dim bas_ = CInt(1440 / countper)
-                                                                    Dim oncekibas = 0
-                                                                    If countper > 0 Then
-                                                                        For adet = 0 To norbyte.Length - dataperhourcount Step dataperhourcount
+                                                                    Dim ornekaraligi = CInt(1440 / gunlukornek)
+                                                                    Dim orneksira = 0
+                                                                    If gunlukornek > 0 Then
+                                                                        For adet = 0 To norbyte.Length - ornekbyte Step ornekbyte
                                                                             Dim dtper As New vDataType
-                                                                            dtper.Tarih = starttime.AddMinutes(oncekibas * bas_)
+                                                                            dtper.Tarih = starttime.AddMinutes(orneksira * ornekaraligi)
                                                                             dtper.BuzSicaklik = norbyte(adet)
                                                                             dtper.OrtamSicaklik = norbyte(adet + 1)
                                                                             dtper.OrtamNem = norbyte(adet + 2)
@@ -397,7 +397,7 @@ Partial Public Class brarevo_device_01
                                                                                 If .OrtamSicaklik < -120 Then .OrtamSicaklik = 0
                                                                             End With
                                                                             oncekidata.Add(dtper)
-                                                                            oncekibas += 1
+                                                                            orneksira += 1
                                                                         Next
                                                                     End If
                                                                     If bitdate.ToShortDateString = starttime.ToShortDateString Then

@@ -3,12 +3,12 @@ Imports System.Windows.Threading
 
 Public Class uc_device
 
-    Public WithEvents Device01 As New BrareVo_Device_01
+    Public WithEvents Device01 As New brarevo_device_01
 
     ''' <summary>
     ''' The fields are set before yenile because the status text is built from host.
     ''' </summary>
-    Public Sub SetConfig(_conntype As BrareVo_Device_01.ConnectType, _host As String)
+    Public Sub SetConfig(_conntype As brarevo_device_01.ConnectType, _host As String)
         conn_type = _conntype
         host = _host
 
@@ -18,7 +18,7 @@ Public Class uc_device
     End Sub
 
     Public host As String
-    Public conn_type As BrareVo_Device_01.ConnectType
+    Public conn_type As brarevo_device_01.ConnectType
 
     Public dispatcherYenilemeTimer As DispatcherTimer
     Public dispatcherYenidenBaglantiDenemeTimer As DispatcherTimer
@@ -268,11 +268,11 @@ Public Class uc_device
 
     Public Property Yenileme As Boolean = True
 
-    Private Sub Device01_OnDataResponse(ByVal sender As Object, ByVal e As BrareVo_Device_01.ResponseListReturn(Of vDataType)) Handles Device01.OnDataResponse
+    Private Sub Device01_OnDataResponse(ByVal sender As Object, ByVal e As brarevo_device_01.ResponseListReturn(Of vDataType)) Handles Device01.OnDataResponse
 
     End Sub
 
-    Private Sub Device01_OnInfoResponse(ByVal sender As Object, ByVal e As BrareVo_Device_01.ResponseReturn) Handles Device01.OnInfoResponse
+    Private Sub Device01_OnInfoResponse(ByVal sender As Object, ByVal e As brarevo_device_01.ResponseReturn) Handles Device01.OnInfoResponse
 
         ' After an error the retry countdown keeps running, so the device is asked again within 30
         ' seconds.
@@ -305,7 +305,7 @@ Public Class uc_device
     Private Sub vlinkbtndurum_MouseLeftButtonUp(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles vlinkbtndurum.MouseLeftButtonUp
 
         ' Only devices on the local network open the detail window; other clicks do nothing.
-        If Me.conn_type = BrareVo_Device_01.ConnectType.UseLocalNetwork Then
+        If Me.conn_type = brarevo_device_01.ConnectType.UseLocalNetwork Then
 
             Dim frm1 As New frmDeviceItem
             frm1.IsConectType = frmDeviceItem.ConnectType.UseLocalNetwork
