@@ -69,27 +69,27 @@ Public Class ExplorerViewerThinItem
     Public bck As Color = Color.FromArgb(0, 0, 0, 0)
     Public Sub SetBackGroundColors()
         Dim stb As Media.Animation.Storyboard
-        Dim cuak As Media.Animation.ColorAnimationUsingKeyFrames
+        Dim renkanimasyonu As Media.Animation.ColorAnimationUsingKeyFrames
         stb = Me.Resources("mousein")
         ' Children(1) animates anagrid's background and Children(0) animates Label1's foreground,
         ' by their order in the XAML. Reordering them there breaks these indices.
-        cuak = stb.Children(1)
+        renkanimasyonu = stb.Children(1)
         ' Gives the item its resting colours before the first hover animation runs.
         anagrid.Background = New SolidColorBrush(BackGroundColorOne)
         Label1.Foreground = New SolidColorBrush(ForeGroundColorOne)
-        cuak.KeyFrames(0).Value = BackGroundColorOne
-        cuak.KeyFrames(1).Value = BackGroundColorTwo
-        cuak = stb.Children(0)
-        cuak.KeyFrames(0).Value = ForeGroundColorOne
-        cuak.KeyFrames(1).Value = ForeGroundColorTwo
+        renkanimasyonu.KeyFrames(0).Value = BackGroundColorOne
+        renkanimasyonu.KeyFrames(1).Value = BackGroundColorTwo
+        renkanimasyonu = stb.Children(0)
+        renkanimasyonu.KeyFrames(0).Value = ForeGroundColorOne
+        renkanimasyonu.KeyFrames(1).Value = ForeGroundColorTwo
         stb = Me.Resources("mouseout")
-        cuak = stb.Children(1)
+        renkanimasyonu = stb.Children(1)
         ' mouseout runs the same colours in reverse: Two back to One.
-        cuak.KeyFrames(0).Value = BackGroundColorTwo
-        cuak.KeyFrames(1).Value = BackGroundColorOne
-        cuak = stb.Children(0)
-        cuak.KeyFrames(0).Value = ForeGroundColorTwo
-        cuak.KeyFrames(1).Value = ForeGroundColorOne
+        renkanimasyonu.KeyFrames(0).Value = BackGroundColorTwo
+        renkanimasyonu.KeyFrames(1).Value = BackGroundColorOne
+        renkanimasyonu = stb.Children(0)
+        renkanimasyonu.KeyFrames(0).Value = ForeGroundColorTwo
+        renkanimasyonu.KeyFrames(1).Value = ForeGroundColorOne
 
     End Sub
     Public Property BackGroundColorOne As System.Windows.Media.Color

@@ -91,11 +91,11 @@ Public Class SeriPortDevice
                                             ' about 1.5 s of silence ends it.
                                             While (True)
                                                 Try
-                                                    Dim incominfbyte As Byte = sp.ReadByte()
+                                                    Dim incomingbyte As Byte = sp.ReadByte()
                                                     i = 0
                                                     ' Each byte becomes one Char, so multi-byte text is
                                                     ' not decoded.
-                                                    SerialData += Convert.ToChar(incominfbyte)
+                                                    SerialData += Convert.ToChar(incomingbyte)
                                                 Catch ex As Exception
                                                     i += 1
                                                     If i > 2 Then

@@ -9,8 +9,8 @@ Imports System.Windows.Shapes
 Imports System.IO
 Partial Public Class UCListExplorerViewer
     Inherits System.Windows.Controls.UserControl
-    Dim ButtonRectHight As Integer = 100
-    Dim ButtonRectWeight As Integer = 80
+    Dim ButtonRectHeight As Integer = 100
+    Dim ButtonRectWidth As Integer = 80
     ''' <summary>
     ''' Holds the item controls themselves, not PathType values. Each control's Tag is its index in
     ''' _list, which is how SelectedItems and the Get methods map a control back to its path.
@@ -97,18 +97,18 @@ Partial Public Class UCListExplorerViewer
         Function GetName() As String
             ' For "C:\a\b\" the parts are "C:", "a", "b", "" and the name is "b". For "C:\a\f.txt"
             ' it is "f.txt".
-            Dim prats() As String = Path.Split("\")
-            If prats.Length = 0 Then
+            Dim parts() As String = Path.Split("\")
+            If parts.Length = 0 Then
                 Return ""
             End If
-            If prats((prats.Length - 1)) = "" Then
-                If prats.Length = 1 Then
+            If parts(parts.Length - 1) = "" Then
+                If parts.Length = 1 Then
                     Return ""
                 Else
-                    Return prats(prats.Length - 2)
+                    Return parts(parts.Length - 2)
                 End If
             Else
-                Return prats(prats.Length - 1)
+                Return parts(parts.Length - 1)
             End If
         End Function
         Function GetPattern() As String
@@ -131,7 +131,7 @@ Partial Public Class UCListExplorerViewer
     Private rect As Border = New Border
 
     Private p1, p2, p3 As Point
-    Private b1 As Boolean = False
+    Private mouseisdown As Boolean = False
     Private ctrlisdown As Boolean = False
 #End Region
 #Region "Events"
@@ -325,9 +325,9 @@ Partial Public Class UCListExplorerViewer
         If _ViewerItemType = ViewerItemTypeEnum.Normal Then
             Dim diziw As Integer
             If _ViewerConTentAligment = ViewerConTentAligmentEnum.Left Then
-                diziw = Me.LayoutRoot.RenderSize.Width \ (ButtonRectWeight + 5)
+                diziw = Me.LayoutRoot.RenderSize.Width \ (ButtonRectWidth + 5)
             Else
-                diziw = Me.LayoutRoot.RenderSize.Height \ (ButtonRectHight + 5)
+                diziw = Me.LayoutRoot.RenderSize.Height \ (ButtonRectHeight + 5)
             End If
             ' In Normal mode the controls are rebuilt only when the count per row or column
             ' changes. For example, a width of 500 gives 500 \ 85 = 5. An unchanged count exits
@@ -562,7 +562,7 @@ ekleKontrol:
             p2 = e.GetPosition(sender)
             p1 = e.GetPosition(sender)
             LayoutRoot.Children.Add(rect)
-            b1 = True
+            mouseisdown = True
             rectyenile()
         Catch ex As Exception
 
@@ -575,7 +575,7 @@ ekleKontrol:
         ' last drag.
         p2 = e.GetPosition(sender)
         p1 = e.GetPosition(sender)
-        If b1 Then
+        If mouseisdown Then
             Dim rctmin_x As Double = rect.Margin.Left
             Dim rctmin_y As Double = rect.Margin.Top
 
@@ -584,7 +584,7 @@ ekleKontrol:
             ' A zero-size box, as from a plain click, leaves the selection to the item's own click
             ' handler.
             If Not rctmax_y = 0 Or Not rctmax_x = 0 Then
-                lstofseleectitems = New List(Of Object)
+                lstofselecteditems = New List(Of Object)
                 For Each tr As Object In LayoutRoot.Children
                     Try
                         ' Children that are not items, such as the selection Border and the empty
@@ -593,21 +593,21 @@ ekleKontrol:
                         ' Items and the box are compared by their margins, because rows are
                         ' positioned by top margin. Touching edges count as overlap.
                         If tmpbtn.Margin.Top + tmpbtn.ActualHeight >= rctmin_y And tmpbtn.Margin.Top <= rctmin_y + rctmax_y And tmpbtn.Margin.Left + tmpbtn.ActualWidth >= rctmin_x And tmpbtn.Margin.Left <= rctmin_x + rctmax_x Then
-                            lstofseleectitems.Add(tr)
+                            lstofselecteditems.Add(tr)
                         End If
                     Catch ex As Exception
 
                     End Try
                 Next
-                RefreshSelected(lstofseleectitems)
+                RefreshSelected(lstofselecteditems)
             End If
         End If
         rectyenile()
         LayoutRoot.Children.Remove(rect)
-        b1 = False
+        mouseisdown = False
     End Sub
 
-    Private lstofseleectitems As New List(Of Object)
+    Private lstofselecteditems As New List(Of Object)
 
     Sub rectyenile()
         If Me.SelectedOneMore Then
@@ -641,7 +641,7 @@ ekleKontrol:
     End Sub
 
     Private Sub LayoutRoot_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles LayoutRoot.MouseMove
-        If b1 Then
+        If mouseisdown Then
             ' p3 is relative to the whole control, so it reflects the visible area used for edge
             ' scrolling. p2 is relative to LayoutRoot, so it is in content coordinates for the
             ' box.
