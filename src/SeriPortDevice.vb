@@ -142,8 +142,7 @@ Public Class SeriPortDevice
 
                 Else
                     sp.PortName = seriportname
-                    Dim baudrate As Integer = 115200
-                    sp.BaudRate = Convert.ToInt32(baudrate)
+                    sp.BaudRate = 115200
                 End If
                 sp.Parity = IO.Ports.Parity.None
                 sp.DataBits = 8

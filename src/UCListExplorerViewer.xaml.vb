@@ -239,7 +239,6 @@ Partial Public Class UCListExplorerViewer
     Private updateisactive As Boolean = False
     Private dosyalar As List(Of FileInfo)
     Sub Review(ByVal pth As String)
-        Dim obj As String
         ' Review is ignored until the previous UpdateControls finishes, because only its end sets
         ' islembitti back to True.
         If islembitti = False Then Exit Sub
@@ -269,9 +268,8 @@ Partial Public Class UCListExplorerViewer
         End Try
 
         ParentPath = Path
-        obj = Path
         islembitti = False
-        If obj = "" Then
+        If Path = "" Then
             ' An empty path clears _list, since no entries are passed in.
             Ekle(Nothing, True, PathTypes.Disc)
             UpdateControls()
@@ -366,9 +364,8 @@ Partial Public Class UCListExplorerViewer
             If FilterList.Count <> 0 And ekle Then
                 ekle = False
                 For Each itmflt As String In FilterList
-                    Dim y As String = tm.GetName
                     ' A filter matches any case-insensitive occurrence of its text in the name.
-                    If Not y.ToLower.LastIndexOf(itmflt.ToLower) = -1 Then
+                    If Not tm.GetName.ToLower.LastIndexOf(itmflt.ToLower) = -1 Then
                         ekle = True
                         Exit For
                     End If

@@ -85,9 +85,8 @@ Partial Public Class brarevo_device_01
         DeviceInfo.Status += " Buzdolabı Sıcaklığı : " & GetStringsTwoReferance(datastr, "<Buzdolabi_Sicaklik>", "</Buzdolabi_Sicaklik>")(0) & vbNewLine
 
         ' The default reading range is the ten days up to the device's own clock.
-        Dim basdate = DeviceInfo.Tarih
-        DeviceInfo.StartedDate = basdate.AddDays(-10)
-        DeviceInfo.EndedDate = basdate
+        DeviceInfo.StartedDate = DeviceInfo.Tarih.AddDays(-10)
+        DeviceInfo.EndedDate = DeviceInfo.Tarih
 
         RaiseEvent OnInfoResponse(Nothing, New ResponseReturn With {.IsError = False})
     End Sub
@@ -195,7 +194,6 @@ Partial Public Class brarevo_device_01
                 ' gathered so far, in the same list instance. Listeners can receive several raises
                 ' per request.
                 Dim oncekidata As New List(Of vDataType)
-                Dim lastdate = Math.Abs((basdate - bitdate).Days)
                 Dim lastmonth = Math.Abs(basdate.Month - bitdate.Month)
                 oncekidata.Clear()
 
@@ -319,7 +317,6 @@ Partial Public Class brarevo_device_01
             Dim task = New Threading.Thread(Sub()
 
                                                 Dim oncekidata As New List(Of vDataType)
-                                                Dim lastdate = Math.Abs((basdate - bitdate).Days)
                                                 oncekidata.Clear()
                                                 If basdate.Year <> bitdate.Year Then
                                                     Throw New Exception("Farklı yıl olamaz")
@@ -358,8 +355,7 @@ Partial Public Class brarevo_device_01
                                                                                          End Sub)
                                                         Exit Sub
                                                     End Try
-                                                    Dim arrays = mstr.ToArray
-                                                    Dim data As String = ConvertBytetoString(arrays)
+                                                    Dim data As String = ConvertBytetoString(mstr.ToArray)
                                                     If Not String.IsNullOrEmpty(data) Then
                                                         Dim taris = GetStringsTwoReferance(data, "<dt>", "</dt>")
                                                         Dim datas = GetStringsTwoReferance(data, "<data>", "</data>")

@@ -21,7 +21,7 @@ Public Class frmAddDevices
                 sp.PortName = seriportname
                 ' The device must use the same framing: 115200 baud, 8 data bits, no parity, one
                 ' stop bit, no handshake.
-                sp.BaudRate = Convert.ToInt32(115200)
+                sp.BaudRate = 115200
                 sp.Handshake = IO.Ports.Handshake.None
                 sp.Parity = IO.Ports.Parity.None
                 sp.DataBits = 8

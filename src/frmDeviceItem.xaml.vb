@@ -64,7 +64,6 @@ Public Class frmDeviceItem
             End If
         Next
 
-        Dim dataSource As EnumerableDataSource(Of vDataType)
         Dim vdauto As EnumerableDataSource(Of vDataType)
         Dim vddata As EnumerableDataSource(Of vDataType)
 
@@ -287,7 +286,7 @@ Public Class frmDeviceItem
 
             If String.IsNullOrEmpty(txtsetupdate.Text) Then
                 ' Day 5 and month 3 give "0503", followed by the year minus 2000.
-                txtsetupdate.Text = GetBasStr(Now.Day).ToString & GetBasStr(Now.Month).ToString & (Now.Year - 2000).ToString
+                txtsetupdate.Text = GetBasStr(Now.Day) & GetBasStr(Now.Month) & (Now.Year - 2000).ToString
             End If
         End If
         cihaztiklama = cihaztiklama + 1

@@ -44,12 +44,10 @@ Partial Public Class frmNumarator
                                            ' thread gets its own value instead of sharing the loop
                                            ' variable.
                                            Dim worker_2 As New System.Threading.Thread(Sub(i As Integer)
-                                                                                    Dim httpResponse As System.Net.HttpWebResponse
                                                                                     Try
                                                                                         Dim httpRequest As System.Net.WebRequest
                                                                                         httpRequest = Net.HttpWebRequest.Create(ipStr + i.ToString + ":80/?info=")
                                                                                         httpRequest.Timeout = 2000
-                                                                                        httpResponse = DirectCast(httpRequest.GetResponse(), System.Net.HttpWebResponse)
                                                                                         Dim sr As System.IO.StreamReader = New System.IO.StreamReader(httpRequest.GetResponse.GetResponseStream)
                                                                                         Dim sonuc As String = sr.ReadToEnd
                                                                                         sr.Close()
@@ -168,13 +166,11 @@ Partial Public Class frmNumarator
             Try
 
                 If device.adi = "1" Then
-                    Dim httpResponse As System.Net.HttpWebResponse
                     Dim httpRequest As System.Net.WebRequest
                     httpRequest = Net.HttpWebRequest.Create(device.ip + "/?msg=" & yazilabilir1)
                     httpRequest.Timeout = 2000
-                    httpResponse = DirectCast(httpRequest.GetResponse(), System.Net.HttpWebResponse)
                     Dim sr As System.IO.StreamReader = New System.IO.StreamReader(httpRequest.GetResponse.GetResponseStream)
-                    Dim sonuc As String = sr.ReadToEnd
+                    sr.ReadToEnd()
                     sr.Close()
 
                     ' The box is cleared only after a reply, so a failed send leaves the number in
@@ -213,13 +209,11 @@ Partial Public Class frmNumarator
             Try
 
                 If device.adi = "3" Then
-                    Dim httpResponse As System.Net.HttpWebResponse
                     Dim httpRequest As System.Net.WebRequest
                     httpRequest = Net.HttpWebRequest.Create(device.ip + "/?msg=" & yazilabilir3)
                     httpRequest.Timeout = 2000
-                    httpResponse = DirectCast(httpRequest.GetResponse(), System.Net.HttpWebResponse)
                     Dim sr As System.IO.StreamReader = New System.IO.StreamReader(httpRequest.GetResponse.GetResponseStream)
-                    Dim sonuc As String = sr.ReadToEnd
+                    sr.ReadToEnd()
                     sr.Close()
                     txtnum2.Text = ""
                 End If

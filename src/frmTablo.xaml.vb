@@ -18,17 +18,17 @@ Public Class frmTablo
         dgv.Columns.Add(otempd)
         dgv.Columns.Add(nem)
 
-        dated.Binding = (New System.Windows.Data.Binding("Tarih"))
-        btempd.Binding = (New System.Windows.Data.Binding("BuzSicaklik"))
-        otempd.Binding = (New System.Windows.Data.Binding("OrtamSicaklik"))
-        nem.Binding = (New System.Windows.Data.Binding("OrtamNem"))
+        dated.Binding = New System.Windows.Data.Binding("Tarih")
+        btempd.Binding = New System.Windows.Data.Binding("BuzSicaklik")
+        otempd.Binding = New System.Windows.Data.Binding("OrtamSicaklik")
+        nem.Binding = New System.Windows.Data.Binding("OrtamNem")
         dated.Header = "Tarih"
         btempd.Header = "Buzdolabı Sıcaklık"
         otempd.Header = "Ortam Sıcaklık"
         nem.Header = "Nem"
         ' List(Of T) raises no change notifications, so myDataList must be filled before the
         ' window loads for its rows to appear.
-        Me.dgv.ItemsSource = (myDataList)
+        Me.dgv.ItemsSource = myDataList
 
 
 

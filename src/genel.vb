@@ -75,7 +75,6 @@ Public Class genel
                                                                                                            Try
                                                                                                                Dim istek As WebRequest = WebRequest.Create(ipadres & i.ToString & ":8080/?who=")
                                                                                                                istek.Timeout = 10000
-                                                                                                               Dim cevap As HttpWebResponse = DirectCast(istek.GetResponse, HttpWebResponse)
                                                                                                                Dim okuyucu As New StreamReader(istek.GetResponse.GetResponseStream)
                                                                                                                Dim veri As String = okuyucu.ReadToEnd
                                                                                                                okuyucu.Close()
@@ -123,10 +122,8 @@ Public Class genel
     ''' </summary>
     Public Shared Function GetTarih(ByVal tar As Date) As String
         Try
-            Dim res As String
             Dim dstr As String = ""
             Dim ystr As String = ""
-            Dim str2 As String = tar.ToShortDateString
             If tar.Day < 10 Then
                 dstr &= "0" & tar.Day
             Else
@@ -137,8 +134,7 @@ Public Class genel
             Else
                 ystr &= tar.Month
             End If
-            res = dstr & "." & ystr & "." & tar.Year
-            Return res
+            Return dstr & "." & ystr & "." & tar.Year
         Catch ex As Exception
             Return tar.ToShortDateString
         End Try
@@ -292,7 +288,6 @@ XmlReTry:
             Dim st As Integer = 0
             Dim iz As Integer = 0
             Dim iz2 As Integer = 0
-            Dim befsen As String
             Do
                 iz = 0
                 iz = datas.IndexOf(nm, st)
@@ -301,8 +296,7 @@ XmlReTry:
                 iz2 = datas.IndexOf(nm2, st)
                 If iz2 = -1 Then Exit Do
                 st = iz + nm.Length
-                befsen = datas.Substring(st, iz2 - st)
-                sonuc.Add(befsen)
+                sonuc.Add(datas.Substring(st, iz2 - st))
             Loop
         Catch ex As Exception
 

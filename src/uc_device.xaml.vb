@@ -45,7 +45,7 @@ Public Class uc_device
             iletisimegecemedialarmi1 = 1
         End If
 
-        Background = New SolidColorBrush(Color.FromArgb(iletisimegecemedialrmred, 55 + 200, 118, 55))
+        Background = New SolidColorBrush(Color.FromArgb(iletisimegecemedialrmred, 255, 118, 55))
 
     End Sub
     Private Sub alarmtimer(ByVal sender As Object, ByVal e As EventArgs)
@@ -59,7 +59,7 @@ Public Class uc_device
             alarmi1 = 1
         End If
 
-        Background = New SolidColorBrush(Color.FromArgb(alrmred, 200 + 55, 55, 55))
+        Background = New SolidColorBrush(Color.FromArgb(alrmred, 255, 55, 55))
 
 
     End Sub
@@ -131,8 +131,7 @@ Public Class uc_device
 
         limyenilemetime += 1
 
-        Dim maxsaniye As Integer = 0
-        maxsaniye = 120
+        Dim maxsaniye As Integer = 120
         pbyenileme.MaxValue = maxsaniye
         pbyenileme.ProgressValue = limyenilemetime
 
