@@ -44,7 +44,7 @@ Class frmCihazlar
     Dim grphdebi As LineGraph = Nothing
     Dim grphanlikseviye As LineGraph = Nothing
 
-    Public IsConectType As ConnectType = Nothing
+    Public IsConnectType As ConnectType = Nothing
 
     Public Host As String
     Public Baud As String

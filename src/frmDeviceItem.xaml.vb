@@ -34,7 +34,7 @@ Public Class frmDeviceItem
     ''' Zero is not a ConnectType member; it stands for "not set", and the window closes on load if
     ''' the caller leaves it so.
     ''' </summary>
-    Public IsConectType As ConnectType = 0
+    Public IsConnectType As ConnectType = 0
     Public Host As String
     Public Baud As String
 
@@ -102,15 +102,15 @@ Public Class frmDeviceItem
 
         vbtntablo.Visibility = Windows.Visibility.Collapsed
 
-        device.SetConfig(IsConectType, Host)
+        device.SetConfig(IsConnectType, Host)
 
-        If IsConectType = 0 Then Me.Close()
+        If IsConnectType = 0 Then Me.Close()
 
-        If IsConectType = ConnectType.UseSerial Then
+        If IsConnectType = ConnectType.UseSerial Then
             lblbaglanti.Content = "Bağlantı : Serial " & Host
         End If
 
-        If IsConectType = ConnectType.UseLocalNetwork Then
+        If IsConnectType = ConnectType.UseLocalNetwork Then
             lblbaglanti.Content = "Bağlantı : Local Network " & Host
         End If
 

@@ -43,7 +43,7 @@ Partial Public Class frmNumarator
                                            ' The address number is passed through Start, so each
                                            ' thread gets its own value instead of sharing the loop
                                            ' variable.
-                                           Dim worker_2 As New System.Threading.Thread(Sub(i As Integer)
+                                           Dim probe As New System.Threading.Thread(Sub(i As Integer)
                                                                                     Try
                                                                                         Dim httpRequest As System.Net.WebRequest
                                                                                         httpRequest = Net.HttpWebRequest.Create(ipStr + i.ToString + ":80/?info=")
@@ -77,7 +77,7 @@ Partial Public Class frmNumarator
 
 
                                                                                 End Sub)
-                                           worker_2.Start(ipNumber)
+                                           probe.Start(ipNumber)
                                            ' Starting all threads takes about 254 × 0.1 s ≈ 25 s,
                                            ' and the last reply can arrive up to 2 s after that.
                                            System.Threading.Thread.Sleep(100)

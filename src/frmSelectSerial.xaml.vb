@@ -68,10 +68,10 @@ Public Class frmSelectSerial
             ' Only tags starting with "http" take the network path; everything else is treated as
             ' a serial "port:baud" tag.
             If baglanti.IndexOf("http") = 0 Then
-                f.IsConectType = frmDeviceItem.ConnectType.UseLocalNetwork
+                f.IsConnectType = frmDeviceItem.ConnectType.UseLocalNetwork
                 f.Host = baglanti
             Else
-                f.IsConectType = frmDeviceItem.ConnectType.UseSerial
+                f.IsConnectType = frmDeviceItem.ConnectType.UseSerial
                 f.Host = baglanti
             End If
 

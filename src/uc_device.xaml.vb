@@ -307,7 +307,7 @@ Public Class uc_device
         If Me.conn_type = brarevo_device_01.ConnectType.UseLocalNetwork Then
 
             Dim frm1 As New frmDeviceItem
-            frm1.IsConectType = frmDeviceItem.ConnectType.UseLocalNetwork
+            frm1.IsConnectType = frmDeviceItem.ConnectType.UseLocalNetwork
             frm1.Host = Me.host
             frm1.ShowDialog()
 
